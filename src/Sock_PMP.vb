@@ -41,11 +41,11 @@ Public Class Sock_PMP
     Public Board_SNString As String
     Public Board_Default_IP_Address As UInteger
     Public Board_Activation_IP_address As UInteger
-    Public Board_Activation_User_Name As Char()
+    Public Board_Activation_User_Name(0 To 63) As Char
     Public Board_Activation_Date As UInteger
     Public Board_Activation_Time As UInteger
     Public Board_Activation_SW_version As UInteger
-    Public Board_Activation_SW_name As Char()
+    Public Board_Activation_SW_name(0 To 111) As Char
     Public NI_getinfo_url As Char() = "http://www.devices.example/devs/get_info.php" + Chr(0)
 #End Region
 
@@ -1238,8 +1238,8 @@ TENTA_AGAIN:
                     paylen = paylen + 1
                 ElseIf data(i) = 4 Then 'end od frame
 
-                    LSB_Byte_Input = data(i - 2)
-                    MSB_Byte_Input = data(i - 1)
+                    LSB_Byte_Input = payload(paylen - 2)
+                    MSB_Byte_Input = payload(paylen - 1)
 
                     'togliamo l'effetto dei due byte del crc
                     payload(paylen - 2) = 0
@@ -1324,6 +1324,7 @@ TENTA_AGAIN:
                             send_bytes = System.Text.Encoding.ASCII.GetBytes("Sample Devices Corp Discovery Tool. Who is there?")
 
                             UDPclient.Send(send_bytes, send_bytes.Length, local_endpoint)
+                            Thread.Sleep(UDP_standard_timeout)
                             While UDPclient.Available > 0
                                 return_bytes = UDPclient.Receive(client)
                                 If return_bytes(0) <> &H4E Then 'N letter

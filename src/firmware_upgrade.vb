@@ -327,7 +327,7 @@ Public Class firmware_upgrade
                             buflength = buflength + bufflength
                         End Try
                         Wrow = Wrow + 1
-                    Loop Until Wrow > 55
+                    Loop Until Wrow > 55 Or sr.EndOfStream
                     For k As UInteger = 0 To buflength - 1
                         flashbuf(k) = flashbuff(k)
 
