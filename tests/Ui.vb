@@ -33,9 +33,27 @@ Public Class Ui
         Return form.Controls.Find(name, True).Single()
     End Function
 
+    ''' <summary>Presses a button, after bringing its tab page to the front.</summary>
     Public Shared Sub Click(form As Form, name As String)
-        CType(Find(form, name), Button).PerformClick()
+        Dim button As Button = Find(form, name)
+        Dim page As TabPage = TryCast(button.Parent, TabPage)
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+        button.PerformClick()
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>Chooses USB, or Ethernet at address, and presses Connect.</summary>
+    Public Shared Sub Connect(form As Form, Optional address As String = Nothing)
+        CType(Find(form, If(address Is Nothing, "mUSB", "mEth")), RadioButton).Checked = True
+        If address IsNot Nothing Then Find(form, "ipddr").Text = address
+        Click(form, "Button2")
+    End Sub
+
+    ''' <summary>Opens an update file through the Browse button of the Firmware Upgrade tab.</summary>
+    Public Sub Browse(form As Form, file As String)
+        FileToOpen = file
+        Click(form, "Button9")
+        FileToOpen = Nothing
     End Sub
 
     Private Sub Answer() Handles Answerer.Tick

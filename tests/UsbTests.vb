@@ -9,6 +9,7 @@ Public Class UsbTests
 
     Public Sub New()
         Environment.SetEnvironmentVariable("USB_INSTRUMENT_SN", "SN0042")
+        FPGA_FTPI.Instrument = New RegisterModel
     End Sub
 
     <Fact>
@@ -43,6 +44,18 @@ Public Class UsbTests
         Ui.Click(form, "Button2")
         Assert.Equal({"No devices connected!"}, Dialogs.Messages)
         Assert.Equal("xx", Ui.Find(form, "stFPGA").Text)
+    End Sub
+
+    <Fact>
+    Public Sub StartWithAUcImageSendsEveryHexDataByteThroughTheBridge()
+        Dim form = Ui.MainWindow()
+        Ui.Connect(form)
+        Dim dataBytes As Integer
+        Dialogs.Browse(form, StandIn.UpdateFile(Nothing, StandIn.HexImage(120, dataBytes)))
+        Ui.Click(form, "startButton")
+        Assert.Equal(2, Dialogs.Messages.Count)
+        Assert.Equal("Upgrade process completed!", Ui.Find(form, "indicator").Text)
+        Assert.Equal(dataBytes, FPGA_FTPI.Instrument.HexDataBytes)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -10,8 +10,8 @@ Namespace NiUsbFTDI
         End Structure
 
         Public Const ModelName As String = "DT5770"
-        ''' <summary>The one instrument on the bus, the same for every connection in the process.</summary>
-        Public Shared ReadOnly Instrument As New RegisterModel
+        ''' <summary>The one instrument on the bus, the same for every connection in the process; a new one is a power cycle.</summary>
+        Public Shared Instrument As New RegisterModel
         Private Opened As Boolean
 
         Public Sub Enumerate(ByRef dl() As FTDIDevices)
