@@ -64,6 +64,6 @@ Public Class AddDeviceManual
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-
+        Me.DialogResult = DialogResult.OK
     End Sub
 End Class

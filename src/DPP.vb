@@ -267,11 +267,11 @@ Public Class DPP
             HAL.ReadFromFPGA(adcdd, REG_MEMOSCILLOSCOPE, 2048)
             ' This is the start index that rotates the circular buffer so the trigger sits before
             ' the last _postlen samples. For example, with TRIGGER_POS 100 and _postlen 500, tmp
-            ' is 100-1547 = -1447, which wraps to 600. _postlen is set only by
+            ' is 100-1547 = -1447, which wraps to 601. _postlen is set only by
             ' DPP_Preview_SetSettings and is 0 before that.
             tmp = TRIGGER_POS - (2047 - _postlen)
             If tmp < 0 Then
-                tmp = 2047 + tmp
+                tmp = 2048 + tmp
             End If
             For jj = tmp To 2047
                 ' REG_TRIG_delay_DATA (28) is used as a shift count; bit 28 of each word is the
@@ -404,10 +404,10 @@ Public Class DPP
             cc = REGISTER_MEMMAP(REG_DECONV_C3)
             dd = REGISTER_MEMMAP(REG_DECONV_C4)
             gg = REGISTER_MEMMAP(REG_DECONV_shift)
-            If (aa > (2 ^ 23 - 1)) Then a = -(2 ^ 32 - 1 - aa) Else a = aa
-            If (bb > (2 ^ 23 - 1)) Then b = -(2 ^ 32 - 1 - bb) Else b = bb
-            If (cc > (2 ^ 23 - 1)) Then c = -(2 ^ 32 - 1 - cc) Else c = cc
-            If (dd > (2 ^ 23 - 1)) Then d = -(2 ^ 32 - 1 - dd) Else d = dd
+            If (aa > (2 ^ 31 - 1)) Then a = -(2 ^ 32 - 1 - aa) Else a = aa
+            If (bb > (2 ^ 31 - 1)) Then b = -(2 ^ 32 - 1 - bb) Else b = bb
+            If (cc > (2 ^ 31 - 1)) Then c = -(2 ^ 32 - 1 - cc) Else c = cc
+            If (dd > (2 ^ 31 - 1)) Then d = -(2 ^ 32 - 1 - dd) Else d = dd
             ' Dividing by 2^30 reverses the scaling applied in DPP_DECONV_setCOEFs.
             h1 = a / ms
             h2 = b / ms

@@ -108,6 +108,8 @@ Public Class EthernetTests
         Ui.Click(dialog, "Button1")
         Assert.Equal("Connection Successful. Press add now.", result.Text)
         Assert.Empty(Dialogs.Messages)
+        Ui.Click(dialog, "Button2")
+        Assert.Equal(DialogResult.OK, dialog.DialogResult)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
