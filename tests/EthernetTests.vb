@@ -80,6 +80,20 @@ Public Class EthernetTests
     End Sub
 
     <Fact>
+    Public Sub StartWithAWholeFlashImageWarnsThenIsRefusedInTheBootloader()
+        Dim form As firmware_upgrade = Ui.MainWindow()
+        Ui.Connect(form, StandIn.Address)
+        Dialogs.Browse(form, StandIn.UpdateFile(New Byte(1023) {}, Nothing, "image.flash"))
+        Ui.Click(form, "startButton")
+        Assert.StartsWith("You are attemptin to reprogram the whole flash.", Dialogs.Messages(0))
+        Assert.Equal("Invalid signature", Dialogs.Messages(1))
+        Dim boot As UInteger
+        form.DPPe.DirectRegRead(boot, &HFFF02006UI)
+        form.DPPe.DirectRegWrite(1, &HFFF02003UI) ' back to standard mode for the other tests
+        Assert.Equal(&H5A010000UI, boot)
+    End Sub
+
+    <Fact>
     Public Sub StartWithAUcImageSendsEveryHexDataByteOverEthernet()
         Dim form = Ui.MainWindow()
         Ui.Connect(form, StandIn.Address)

@@ -41,14 +41,14 @@ Public Module StandIn
     End Function
 
     ''' <summary>A zipped update file whose content.xml names the images given (Nothing: left out).</summary>
-    Public Function UpdateFile(fpgaImage As Byte(), ucImage As String) As String
+    Public Function UpdateFile(fpgaImage As Byte(), ucImage As String, Optional fpgaName As String = "fpga.bin") As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Dim content As String = Path.Combine(folder, "content")
         Directory.CreateDirectory(content)
         Dim xml As String = "<DT5770>"
         If fpgaImage IsNot Nothing Then
-            File.WriteAllBytes(Path.Combine(content, "fpga.bin"), fpgaImage)
-            xml &= "<FPGA><version>3.1</version><filename>fpga.bin</filename></FPGA>"
+            File.WriteAllBytes(Path.Combine(content, fpgaName), fpgaImage)
+            xml &= "<FPGA><version>3.1</version><filename>" & fpgaName & "</filename></FPGA>"
         End If
         If ucImage IsNot Nothing Then
             File.WriteAllText(Path.Combine(content, "uc.hex"), ucImage)

@@ -47,6 +47,16 @@ Public Class UsbTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionChoiceShowsOrHidesTheChangeIpNote()
+        Dim form = Ui.MainWindow()
+        Dim note = Ui.Find(form, "wChIp")
+        CType(Ui.Find(form, "mUSB"), RadioButton).Checked = True
+        Assert.True(note.Visible)
+        CType(Ui.Find(form, "mEth"), RadioButton).Checked = True
+        Assert.False(note.Visible)
+    End Sub
+
+    <Fact>
     Public Sub StartWithAUcImageSendsEveryHexDataByteThroughTheBridge()
         Dim form = Ui.MainWindow()
         Ui.Connect(form)
