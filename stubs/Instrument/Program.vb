@@ -14,6 +14,8 @@ Module Program
     Private Const DISCOVERY_PORT As Integer = 30303
     Private Const SERIAL As String = "STANDIN1"
     Private ReadOnly UcVersion As Byte() = {1, 3}
+    ''' <summary>The hardware code that GET_VERSION and discovery answer with.</summary>
+    Private ReadOnly HwCode As Byte() = {&HF1, &HCA, &H60, &HD}
     Private ReadOnly Registers As New RegisterModel
     Private ReadOnly Config(4095) As Byte
     Private Address As IPAddress
@@ -101,14 +103,14 @@ Module Program
                                               End Sub
             Select Case command
                 Case &H1 ' GET_VERSION
-                    answer(New Byte() {&HF1, &HCA, &H60, &HD}.Concat(UcVersion).ToArray())
+                    answer(HwCode.Concat(UcVersion).ToArray())
                     Log("GET_VERSION")
                 Case &H2 ' ERASE_FLASH
                     answer({})
                     Log("ERASE_FLASH")
                 Case &H3 ' UPLOAD_FW
                     Dim before As Integer = Registers.HexDataBytes
-                    Registers.CountHexData(payload.ToArray(), payload.Count)
+                    Registers.CountHexData(payload.ToArray())
                     answer({})
                     Log(String.Format("UPLOAD_FW {0} HEX data bytes, {1} in all", Registers.HexDataBytes - before, Registers.HexDataBytes))
                 Case &H5
@@ -197,7 +199,7 @@ Module Program
                 record(0) = Asc("D")
                 Array.Copy(New Byte() {2, 0, 0, 0, 0, 1}, 0, record, 1, 6)
                 Address.GetAddressBytes().CopyTo(record, 10)
-                Array.Copy(New Byte() {&HF1, &HCA, &H60, &HD}, 0, record, 17, 4)
+                HwCode.CopyTo(record, 17)
                 UcVersion.CopyTo(record, 21)
                 record(26) = UDP_PORT >> 8 : record(27) = UDP_PORT And &HFF
                 record(31) = TCP_PORT >> 8 : record(32) = TCP_PORT And &HFF

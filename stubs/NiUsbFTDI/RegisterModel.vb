@@ -47,7 +47,7 @@ Namespace NiUsbFTDI
                         For i = 0 To length - 1
                             bytes(i) = Read(CUInt(BRIDGE_DATA + i)) And &HFF
                         Next
-                        CountHexData(bytes, length)
+                        CountHexData(bytes)
                     End If
                     Regs(&HFFFD0002UI) = 1
                 End If
@@ -58,11 +58,11 @@ Namespace NiUsbFTDI
         ''' Adds the data bytes of the HEX records in bytes (count, address high, address low, type,
         ''' data, checksum) whose checksum holds; type 0 records carry data.
         ''' </summary>
-        Public Sub CountHexData(ByVal bytes() As Byte, ByVal length As Integer)
+        Public Sub CountHexData(ByVal bytes() As Byte)
             Dim i As Integer = 0
-            While i + 5 <= length
+            While i + 5 <= bytes.Length
                 Dim size As Integer = bytes(i)
-                If i + size + 5 > length Then Exit While
+                If i + size + 5 > bytes.Length Then Exit While
                 Dim sum As Integer = 0
                 For k = i To i + size + 4
                     sum += bytes(k)
