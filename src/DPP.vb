@@ -296,6 +296,11 @@ Public Class DPP
                 cnt1 += 1
             Next
             For jj = 0 To tmp - 1
+                If (((adcdd(jj) >> REG_TRIG_delay_DATA) And &H1) <> 0) Then
+                    energytrigger(cnt1) = 1
+                Else
+                    energytrigger(cnt1) = 0
+                End If
                 data1(cnt1) = Val((adcdd(jj) >> 14) And &H3FFF)
                 If (data1(cnt1) > &H2000) And u1 Then
                     data1(cnt1) = data1(cnt1) - &H4000
@@ -640,10 +645,10 @@ Public Class DPP
     End Function
 
     Public Function DPP_DIGITIZER(ByRef Data() As Integer, ByVal NumberOfSample As Integer, ByVal PreTrigger As Integer)
-        Dim ADC1(1000000) As UInt32
-        ' Each requested event adds 2250 words, so 4 events read 9000 words per pass. ADC1 holds
-        ' 1,000,001 words, so NumberOfSample above 444 asks for more words than the buffer holds.
+        ' Each requested event adds 1125 words, so 4 events read 4500 words per pass; ADC1 holds
+        ' one pass.
         Dim READCOUNT As Double = 9000 / 2 * (NumberOfSample / 4)
+        Dim ADC1(READCOUNT) As UInt32
         Dim EVENTFULL As Integer = 2048
         Dim eventflag As Integer = 0
         Dim counter As Integer = 0
@@ -706,9 +711,9 @@ Public Class DPP
     End Function
     Public Function DPP_TimeLimit(ByVal shift As UInt32)
         REGISTER_MEMMAP(REG_TIME_shiftREG) = shift
-        ' For example, shift 3 gives 65535*8 = 524280. From shift 16 on, the product exceeds
-        ' Integer and the assignment throws.
-        Dim result As Integer = (2 ^ 16 - 1) * (2 ^ shift)
+        ' For example, shift 3 gives 65535*8 = 524280. From shift 17 on, the product exceeds
+        ' 32 bits and the assignment throws.
+        Dim result As UInt32 = (2 ^ 16 - 1) * (2 ^ shift)
         REGISTER_MEMMAP(REG_TIME_limitREG) = result
     End Function
     Public Function DPP_GetTimeLimit(ByRef shift As UInt32)

@@ -64,6 +64,7 @@ Public Class Sock_PMP
     Private STATUS_connesso As Boolean
     Private UDP_standard_timeout = 1000
     Private UDP_FWUP_timeout = 250
+    Private UDP_FWUP_retries = 20
     Private crc_table() As UShort = {0, &H1021, &H2042, &H3063, &H4084, &H50A5, &H60C6, &H70E7, _
         &H8108, &H9129, &HA14A, &HB16B, &HC18C, &HD1AD, &HE1CE, &HF1EF}
 #End Region
@@ -182,7 +183,7 @@ Public Class Sock_PMP
                     Next
                 End If
 
-                buffer_length_1 = (commbuf(10) + 1 + commbuf(9) * 256) * 4
+                buffer_length_1 = (commbuf(11) + 1 + commbuf(10) * 256 + commbuf(9) * 256 * 256) * 4
                 max_buffer_length = 65536 'pow(2,16)
                 buffer_length_2 = buffer_length_1 \ max_buffer_length
                 buffer_length_1 = buffer_length_1 - buffer_length_2 * max_buffer_length
@@ -236,6 +237,7 @@ Public Class Sock_PMP
                 client.ReceiveTimeout = 100
                 client.SendTimeout = 100
                 If successo = False Then
+                    client.Close()
                     COMM_connesso = False
                     COMM_OpenConnection = False
                     COMM_client_esistente = False
@@ -295,7 +297,7 @@ Public Class Sock_PMP
 
             Else
                 COMM_OpenConnection = False
-                COMM_connesso = False
+                COMM_connesso = True
             End If
         End If
 
@@ -333,8 +335,6 @@ Public Class Sock_PMP
         Dim still_to_read, to_read, haveread, just_read As UInt32
 
         Dim thispass_writted, buf_length, thispass_readed As Integer
-        [rem] = addr
-        temp_length = (length - 1)
 
 
         ReDim commbuf(0 To 200)
@@ -342,6 +342,8 @@ Public Class Sock_PMP
         ReDim tmp_buf(2097152)
 
 TENTA_AGAIN:
+        [rem] = addr
+        temp_length = (length - 1)
 
         Thread.Sleep(10)
 
@@ -392,7 +394,7 @@ TENTA_AGAIN:
                             to_read = to_read + just_read
                             still_to_read = still_to_read - just_read
                         End While
-                        current_position = current_position + bufferlength
+                        current_position = current_position + to_read
 
                         to_read = 0
                         haveread = 65536 * 32
@@ -403,19 +405,7 @@ TENTA_AGAIN:
                             to_read = to_read + just_read
                             still_to_read = still_to_read - just_read
                         End While
-                        current_position = current_position + bufferlength
-
-
-                        to_read = 0
-                        haveread = 65536 * 32
-                        still_to_read = haveread
-                        While to_read < haveread
-                            just_read = stream.Read(tmp_buf, 0, still_to_read)
-                            Buffer.BlockCopy(tmp_buf, 0, d, current_position + to_read, just_read)
-                            to_read = to_read + just_read
-                            still_to_read = still_to_read - just_read
-                        End While
-                        current_position = current_position + bufferlength
+                        current_position = current_position + to_read
 
 
                         to_read = 0
@@ -427,13 +417,25 @@ TENTA_AGAIN:
                             to_read = to_read + just_read
                             still_to_read = still_to_read - just_read
                         End While
-                        current_position = current_position + bufferlength
+                        current_position = current_position + to_read
+
+
+                        to_read = 0
+                        haveread = 65536 * 32
+                        still_to_read = haveread
+                        While to_read < haveread
+                            just_read = stream.Read(tmp_buf, 0, still_to_read)
+                            Buffer.BlockCopy(tmp_buf, 0, d, current_position + to_read, just_read)
+                            to_read = to_read + just_read
+                            still_to_read = still_to_read - just_read
+                        End While
+                        current_position = current_position + to_read
 
 
                     Next
                 End If
 
-                buffer_length_1 = (commbuf(10) + 1 + commbuf(9) * 256) * 4
+                buffer_length_1 = (commbuf(11) + 1 + commbuf(10) * 256 + commbuf(9) * 256 * 256) * 4
                 max_buffer_length = 65536 * 32
                 buffer_length_2 = buffer_length_1 \ max_buffer_length
                 buffer_length_1 = buffer_length_1 - buffer_length_2 * max_buffer_length
@@ -448,7 +450,7 @@ TENTA_AGAIN:
                         to_read = to_read + just_read
                         still_to_read = still_to_read - just_read
                     End While
-                    current_position = current_position + bufferlength
+                    current_position = current_position + to_read
                 Next
 
                 to_read = 0
@@ -460,7 +462,7 @@ TENTA_AGAIN:
                     to_read = to_read + just_read
                     still_to_read = still_to_read - just_read
                 End While
-                current_position = current_position + bufferlength
+                current_position = current_position + to_read
 
             Else 'se il numero di byte richiesto è inferiore a 2M
 
@@ -480,7 +482,7 @@ TENTA_AGAIN:
                     to_read = to_read + just_read
                     still_to_read = still_to_read - just_read
                 End While
-                current_position = current_position + bufferlength
+                current_position = current_position + to_read
             End If
 
 
@@ -666,6 +668,7 @@ TENTA_AGAIN:
         Dim last_line As String
         Dim strLine As String
         Dim i, j, k, tot_bytes As UShort
+        Dim tries As Integer
         Dim success As Boolean
         Dim line As UInt32
         Dim rx_len As UInt16
@@ -676,6 +679,7 @@ TENTA_AGAIN:
 
         STATUS_socket.ReceiveTimeout = UDP_FWUP_timeout
         Dim tx_len As UInt16
+        success = True
         While Not SR.EndOfStream
             tot_bytes = 0
             i = 1
@@ -714,7 +718,8 @@ TENTA_AGAIN:
 
 
             rx_len = 0
-            While rx_len = 0
+            tries = 0
+            While rx_len = 0 And tries < UDP_FWUP_retries
                 STATUS_send_frame(tx_buf)
                 Thread.Sleep(20)
                 Try
@@ -722,7 +727,13 @@ TENTA_AGAIN:
                 Catch ex As Exception
                     rx_len = 0
                 End Try
+                tries = tries + 1
             End While
+            'a chunk that the board never acknowledges ends the upload as failed
+            If rx_len = 0 Then
+                success = False
+                Exit While
+            End If
 
         End While
         SR.Close()
@@ -850,6 +861,7 @@ TENTA_AGAIN:
         Dim rx_len As Byte
         Dim i As UInteger
         Dim j As UInteger
+        Dim written As Boolean = True
 
         Dim tmp_config(0 To 4096) As Byte
         Dim rx_buf(0 To 32) As Byte
@@ -989,8 +1001,8 @@ TENTA_AGAIN:
 
                 Try
 
-                    If STATUS_send_frame(tmp_buf) Then
-
+                    If Not STATUS_send_frame(tmp_buf) Then
+                        written = False
                     End If
 
                     Thread.Sleep(400)
@@ -1003,8 +1015,11 @@ TENTA_AGAIN:
 
                         tx_len = tx_len
 
+                    Else
+                        written = False
                     End If
                 Catch ex As Exception
+                    written = False
                 End Try
 
 
@@ -1012,7 +1027,7 @@ TENTA_AGAIN:
 
             STATUS_socket.ReceiveTimeout = UDP_standard_timeout
 
-            Return True
+            Return written
 
 
         End If

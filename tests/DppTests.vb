@@ -60,9 +60,12 @@ Public Class DppTests
         Assert.Equal(5UI, word0)
     End Sub
 
-    ''' <summary>Channel A is the sample's index, channel B 16383 minus it (read signed: -1-index).</summary>
+    ''' <summary>
+    ''' Channel A is the sample's index, channel B 16383 minus it (read signed: -1-index); odd samples
+    ''' carry the energy trigger flag.
+    ''' </summary>
     Private Sub Capture(triggerPos As Integer, ready As Boolean)
-        Device.Write(&H20000UI, Enumerable.Range(0, 2048).Select(Function(j) CUInt((j << 14) Or (16383 - j))).ToArray(), 2048)
+        Device.Write(&H20000UI, Enumerable.Range(0, 2048).Select(Function(j) CUInt(((j Mod 2) << 28) Or (j << 14) Or (16383 - j))).ToArray(), 2048)
         Device.Write(Slot(15), CUInt(If(ready, 1 << 12, 0) Or triggerPos))
     End Sub
 
@@ -79,6 +82,7 @@ Public Class DppTests
             Assert.Equal(0, Driver.DPP_Preview_GetDATA(a, b, energy, True, True))
             Dim start As Integer = triggerPos + POSTLEN + 1 - 2048
             Assert.Equal(Enumerable.Range(0, 2048).Select(Function(k) CDbl((start + k + 2048) Mod 2048)), a.Take(2048))
+            Assert.Equal(a.Take(2048).Select(Function(index) index Mod 2), energy.Take(2048))
             Assert.Equal(CDbl(triggerPos), a(2047 - POSTLEN))
             Assert.Equal(-1.0 - triggerPos, b(2047 - POSTLEN))
         Next
@@ -108,6 +112,12 @@ Public Class DppTests
         Assert.Equal(2, Driver.DPP_DIGITIZER(data, 2, 0))
         Assert.Equal({5, -1, -8191, 2}, data.Take(4))
         Assert.Equal({9, 10}, data.Skip(2048).Take(2))
+
+        ' 900 events are read in one pass of 1,012,500 words.
+        Dim events = Enumerable.Range(0, 1800).Select(Function(i) If(i Mod 2 = 0, word(i, 1), &HFFFFFFFFUI)).ToArray()
+        Device.Write(&HF0000UI, events, events.Length)
+        Assert.Equal(900, Driver.DPP_DIGITIZER(data, 900, 0))
+        Assert.Equal({1798, 1}, data.Skip(899 * 2048).Take(2))
     End Sub
 
     <Fact>

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports WindowsApplication2
@@ -23,6 +25,33 @@ Public Class SockPmpTests
         Assert.True(sock.COMM_WriteReg(&HDEADBEEFUI, &H30400))
         Assert.Equal(&HDEADBEEFUI, CUInt(sock.COMM_ReadReg(&H30400)))
 
+        ' Past 64 KB a write goes in chunks, past 2 MB a read does: every word lands in its place.
+        Dim large = Enumerable.Range(0, 530000).Select(Function(i) CUInt(i)).ToArray()
+        Assert.True(sock.COMM_WriteToFPGA(large, &H100000, large.Length))
+        Dim largeBack(large.Length - 1) As UInt32
+        Assert.True(sock.COMM_ReadFromFPGA(largeBack, &H100000, large.Length))
+        Assert.Equal(large, largeBack)
+        Assert.True(sock.LastReadSpeed > 0)
+
+        ' A read request that a relay drops times out; the read asks again for the same words.
+        Dim relay As New TcpListener(IPAddress.Loopback, 0)
+        relay.Start()
+        Tasks.Task.Run(Sub()
+                           Dim program = relay.AcceptTcpClient().GetStream()
+                           Dim instrument = New TcpClient(StandIn.Address, sock.Board_TCP_Port).GetStream()
+                           Dim dropped(11) As Byte
+                           program.Read(dropped, 0, dropped.Length)
+                           instrument.CopyToAsync(program)
+                           program.CopyTo(instrument)
+                       End Sub)
+        Dim relayed As New Sock_PMP
+        Assert.True(relayed.COMM_OpenConnection("127.0.0.1", CType(relay.LocalEndpoint, IPEndPoint).Port))
+        Array.Clear(back, 0, back.Length)
+        Assert.True(relayed.COMM_ReadFromFPGA(back, &H30000, back.Length))
+        Assert.Equal(block, back)
+        relayed.COMM_CloseConnection()
+        relay.Stop()
+
         sock.COMM_CloseConnection()
         Assert.False(sock.COMM_get_status())
         Assert.False(sock.COMM_WriteReg(1, &H30400))
@@ -41,7 +70,7 @@ Public Class SockPmpTests
         Dim hex As String = IO.Path.GetTempFileName()
         IO.File.WriteAllText(hex, StandIn.HexImage(30, dataBytes))
         Dim before As Integer = StandIn.HexBytesReceived()
-        sock.STATUS_Upload_FW(hex)
+        Assert.True(sock.STATUS_Upload_FW(hex))
         Dim record As Byte() = {2, 0, &H10, 0, 1, 4, &HE9}
         sock.STATUS_Send_FW_Chunk(record, record.Length, 0)
         Assert.Equal(dataBytes + 2, StandIn.HexBytesReceived() - before)
@@ -53,6 +82,17 @@ Public Class SockPmpTests
         Assert.True(sock.STATUS_Strobe_FPGA_Power_Supply())
         Thread.Sleep(300)
         Assert.Equal(counts.Select(Function(c) c + 1), commands.Select(AddressOf Logged))
+    End Sub
+
+    ''' <summary>Nothing answers on the control port: the upload and the configuration write fail.</summary>
+    <Fact>
+    Public Sub ControlCommandsThatGetNoAnswerFail()
+        Dim sock As New Sock_PMP
+        Assert.False(sock.STATUS_Open_Connection("127.0.0.1", sock.Board_UDP_Port))
+        Dim hex As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(hex, StandIn.HexImage(2, 0))
+        Assert.False(sock.STATUS_Upload_FW(hex))
+        Assert.False(sock.STATUS_Write_Conf())
     End Sub
 
     <Fact>
