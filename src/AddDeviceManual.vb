@@ -9,12 +9,13 @@ Public Class AddDeviceManual
         Dim tempSocketDevice As New Sock_PMP
         Dim TestStatusTCP As Boolean = False
         Dim TestStatusUDP As Boolean = False
+        Dim remotePort, controlPort As UShort
         'Start the Handshake routine...
         Label4.Text = "Starting test... (TCP)"
         ' Lets the label repaint before the connect call blocks the UI thread.
         Application.DoEvents()
-        ' Convert.ToUInt32 throws on empty or non-numeric port text.
-        If tempSocketDevice.COMM_OpenConnection(TextBox1.Text, Convert.ToUInt32(TextBox2.Text)) Then
+        ' A port box that holds no port number fails its part of the test.
+        If UShort.TryParse(TextBox2.Text, remotePort) AndAlso tempSocketDevice.COMM_OpenConnection(TextBox1.Text, remotePort) Then
             Label4.Text = "Connection Successful. (TCP)"
             Application.DoEvents()
             TestStatusTCP = True
@@ -24,7 +25,7 @@ Public Class AddDeviceManual
 
         Label4.Text = "Starting test... (UDP)"
         Application.DoEvents()
-        If tempSocketDevice.STATUS_Open_Connection(TextBox1.Text, Convert.ToUInt32(TextBox3.Text)) = True Then
+        If UShort.TryParse(TextBox3.Text, controlPort) AndAlso tempSocketDevice.STATUS_Open_Connection(TextBox1.Text, controlPort) = True Then
             Label4.Text = "Connection Successful. (UDP)"
             TestStatusUDP = True
             Application.DoEvents()
@@ -33,15 +34,16 @@ Public Class AddDeviceManual
 
         If TestStatusUDP = True Then
             Label4.Text = "Connection Successful. Press add now."
-            Button1.Enabled = True
+            Button2.Enabled = True
         Else
             Label4.Text = "Test failed!"
+            Button2.Enabled = False
         End If
         ' Control port up but remote port down means bootloader mode.
         If TestStatusUDP = True And TestStatusTCP = False Then
             MsgBox("You can add the instrument but it is in bootloader mode.", MsgBoxStyle.Information)
         End If
-        Button2.Enabled = True
+        Button1.Enabled = True
     End Sub
 
     Private Sub AddDeviceManual_Load(sender As Object, e As EventArgs) Handles MyBase.Load

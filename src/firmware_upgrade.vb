@@ -358,6 +358,7 @@ Public Class firmware_upgrade
 
 
                 Loop
+                sr.Close()
                 indicator.Text = "System is now rebooting..."
                 DPPe.DirectRegWrite(&HF1CB, &HFFFD0002UI)
                 DPPe.DirectRegWrite(4, &HFFFD0000UI)
@@ -439,8 +440,8 @@ Public Class firmware_upgrade
             End If
             indicator.Text = "Upgrade process completed!"
             Application.DoEvents()
-            startButton.Enabled = True
         End If
+        startButton.Enabled = True
     End Sub
     Private Function WaitFree(ByVal FLASHCONTROLLERBA As UInt32)
         Dim target As New DateTime
@@ -473,16 +474,18 @@ anotherwait:
         Return 0
     End Function
     Private Function LOADBITSTREAMFROMFILE(ByVal FILENAME As String, ByVal offset As Integer, ByVal devid As String)
+        Dim image As IO.FileStream = Nothing
         Try
             Dim rij As New RijndaelManaged
 
             rij.IV = {&H2, &H17, &H23, &H53, &H7, &H23, &H1C, &H22, &H5E, &H19, &H2D, &H2, &H49, &H1A, &H1B, &H4E}
 
             Dim signeddata As String = "<SECRET_KEY>" + devid
-            Dim signedbin() As Byte = New Byte(14) {}
+            Dim signedbin() As Byte = New Byte(15) {}
             System.Text.Encoding.UTF8.GetBytes(signeddata).CopyTo(signedbin, 0)
 
-            Dim tr As New CryptoStream(IO.File.Open(FILENAME, IO.FileMode.Open), rij.CreateDecryptor(signedbin, rij.IV), CryptoStreamMode.Read)
+            image = IO.File.Open(FILENAME, IO.FileMode.Open)
+            Dim tr As New CryptoStream(image, rij.CreateDecryptor(signedbin, rij.IV), CryptoStreamMode.Read)
 
             Dim ms As New System.IO.MemoryStream
             tr.CopyTo(ms)
@@ -508,7 +511,7 @@ anotherwait:
             tr.Close()
             Return 1
         Catch ex As Exception
-
+            If image IsNot Nothing Then image.Close()
             MsgBox("Invalid signature", MsgBoxStyle.Critical)
             Return -1
         End Try
@@ -555,7 +558,7 @@ anotherwait:
         'erase phase
         numberofpage = Math.Ceiling(BITSTREAM_length * 4 / (256 * 256))
         ProgressBar1.Maximum = 100
-        For pageprog = 0 To numberofpage
+        For pageprog = 0 To numberofpage - 1
             indicator.Text = "Erasing flash: " & pageprog & "/" & numberofpage - 1
             Application.DoEvents()
             'erase page
@@ -564,7 +567,7 @@ anotherwait:
             DPPe.DirectRegWrite(1, FLASHCONTROLLERBA + &H0)
             DPPe.DirectRegWrite(3, FLASHCONTROLLERBA + &H0)
             Threading.Thread.Sleep(100)
-            If WaitFree(FLASHCONTROLLERBA) = -1 Then GoTo terminate 'wait for the end
+            If WaitFree(FLASHCONTROLLERBA) = -1 Then errors = errors + 1 : GoTo terminate 'wait for the end
         Next pageprog
         DebugAutoMsg(44)
 
@@ -574,7 +577,7 @@ anotherwait:
             curraddress = FLASHADDRESS + pageprog * 256 * 256
             DPPe.DirectRegWrite(curraddress, &HFFF02001UI)
             Threading.Thread.Sleep(10)
-            If WaitFree(FLASHCONTROLLERBA) = -1 Then GoTo terminate 'wait for the end
+            If WaitFree(FLASHCONTROLLERBA) = -1 Then errors = errors + 1 : GoTo terminate 'wait for the end
             index = pageprog * 256 * 64
             For j = 0 To 255
                 DebugAutoMsg(45)
@@ -593,7 +596,7 @@ anotherwait:
                 DPPe.DirectRegWrite(4, FLASHCONTROLLERBA + &H0)
                 Threading.Thread.Sleep(10)
                 DebugAutoMsg(46)
-                If WaitFree(FLASHCONTROLLERBA) = -1 Then GoTo terminate 'wait for the end
+                If WaitFree(FLASHCONTROLLERBA) = -1 Then errors = errors + 1 : GoTo terminate 'wait for the end
 
                 For i = 0 To 63
                     readdata(i) = 0
@@ -720,10 +723,10 @@ terminate:
 
             Dim xDocument As System.Xml.XmlDocument = New System.Xml.XmlDocument()
             xDocument.XmlResolver = Nothing
-            xDocument.Load(temmpath + "\content.xml")
 
             Dim xnList As Xml.XmlNodeList
             Try
+                xDocument.Load(temmpath + "\content.xml")
                 xnList = xDocument.SelectNodes("/DT5770")
 
 

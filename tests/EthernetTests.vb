@@ -118,7 +118,12 @@ Public Class EthernetTests
         Assert.Equal("Test failed!", result.Text)
 
         dialog.Controls("TextBox1").Text = StandIn.Address
+        dialog.Controls("TextBox3").Text = ""
+        Ui.Click(dialog, "Button1")
+        Assert.Equal("Test failed!", result.Text)
+
         dialog.Controls("TextBox2").Text = "9762"
+        dialog.Controls("TextBox3").Text = "6234"
         Ui.Click(dialog, "Button1")
         Assert.Equal("Connection Successful. Press add now.", result.Text)
         Assert.Empty(Dialogs.Messages)
