@@ -529,8 +529,10 @@ TENTA_AGAIN:
 
     Public Function STATUS_Open_Connection(ByVal ipadd As String, ByVal port As UInteger)
         STATUS_socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-        Dim ipee As IPAddress = IPAddress.Parse(ipadd)
+        Dim ipee As IPAddress
         Dim fw_str, version As String
+        'an address that does not parse opens nothing
+        If Not IPAddress.TryParse(ipadd, ipee) Then Return False
         fw_str = ""
         version = ""
 

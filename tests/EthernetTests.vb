@@ -117,6 +117,10 @@ Public Class EthernetTests
         Ui.Click(dialog, "Button1")
         Assert.Equal("Test failed!", result.Text)
 
+        dialog.Controls("TextBox1").Text = ""
+        Ui.Click(dialog, "Button1")
+        Assert.Equal("Test failed!", result.Text)
+
         dialog.Controls("TextBox1").Text = StandIn.Address
         dialog.Controls("TextBox3").Text = ""
         Ui.Click(dialog, "Button1")
