@@ -112,12 +112,12 @@ Public Class DPP
     Public HAL As New HALv1
     Private IP_addr As String = "192.168.0.124"
     Private _postlen As Integer
-    Private _ss = Convert.ToInt32("10111011", 2)
-    Private _R50 = 0
-    Private _indiv2 = 0
-    Private _Creset = 0
-    Private _div1 = 0
-    Private _div2 = 0
+    Private _ss As Integer = Convert.ToInt32("10111011", 2)
+    Private _R50 As Integer = 0
+    Private _indiv2 As Integer = 0
+    Private _Creset As Integer = 0
+    Private _div1 As Integer = 0
+    Private _div2 As Integer = 0
     Public Function SetDPPRegister(ByVal value As UInt32, ByVal address As UInt32)
         REGISTER_MEMMAP(address) = value
         Return 1
@@ -155,53 +155,50 @@ Public Class DPP
         Return 1
     End Function
     Public Function ConnectETH_DPP(ipaddress As String)
-        Dim res As Object
         IP_addr = ipaddress
-        res = HAL.EthernetConnect(ipaddress)
-        ' REG_DACOFFSET is 10, so this waits 10 ms.
-        Threading.Thread.Sleep(REG_DACOFFSET)
+        HAL.EthernetConnect(ipaddress)
+        Threading.Thread.Sleep(10)
         SyncToDevice()
         SyncFromDevice()
         DirectRegWrite(&H0, &H0)
         DirectRegWrite(&H0, &H0)
         DirectRegWrite(&H0, &HFFFFFFFEUI)
         DirectRegWrite(&H0, &HFFFFFFFEUI)
-        Threading.Thread.Sleep(REG_DACOFFSET)
-        Dim zind As UInt32
-        DirectRegRead(zind, &HA0004)
+        Threading.Thread.Sleep(10)
+        Dim identifier As UInt32
+        DirectRegRead(identifier, &HA0004)
         ' The connection counts as good only if one of two fixed identifier registers returns its
         ' expected value. Otherwise the method returns False even though the transport is open.
-        If (zind = &HAB90FC02UI) Then
+        If (identifier = &HAB90FC02UI) Then
             Return True
         End If
-        DirectRegRead(zind, &HFFFE0006UI)
-        If (zind = &H5A0F0000) Then
+        DirectRegRead(identifier, &HFFFE0006UI)
+        If (identifier = &H5A0F0000) Then
             Return True
         End If
         Return False
     End Function
     Public Function ConnectUSB_DPP(SN As String)
-        Dim res As Object
-        res = HAL.USBConnect(SN)
+        HAL.USBConnect(SN)
         ' On USB the two &HFFFFFFFE writes to register 0 come before the sync and the two zero
         ' writes after it. ConnectETH_DPP uses the opposite order.
         HAL.WriteReg(1, &HFFFFF)
         DirectRegWrite(&H0, &HFFFFFFFEUI)
         DirectRegWrite(&H0, &HFFFFFFFEUI)
-        Threading.Thread.Sleep(REG_DACOFFSET)
+        Threading.Thread.Sleep(10)
         ' SyncToDevice runs before SyncFromDevice, so the local copy is pushed first. On a new
         ' instance every register in the copy is zero.
         SyncToDevice()
         SyncFromDevice()
         DirectRegWrite(&H0, &H0)
         DirectRegWrite(&H0, &H0)
-        Dim zind As UInt32
-        DirectRegRead(zind, &HA0004)
-        If (zind = &HAB90FC02UI) Then
+        Dim identifier As UInt32
+        DirectRegRead(identifier, &HA0004)
+        If (identifier = &HAB90FC02UI) Then
             Return True
         End If
-        DirectRegRead(zind, &HFFFE0006UI)
-        If (zind = &H5A0F0000) Then
+        DirectRegRead(identifier, &HFFFE0006UI)
+        If (identifier = &H5A0F0000) Then
             Return True
         End If
         Return False
@@ -242,8 +239,7 @@ Public Class DPP
         Rescale = REGISTER_MEMMAP(REG_decimator_counterREG)
     End Function
     Public Function DPP_Preview_GetCPS(ByRef incps As Double, ByRef outcps As Double, ByRef resetcps As Double)
-        Dim xx As UInt32
-        xx = SyncFromDevice()
+        SyncFromDevice()
         incps = REGISTER_MEMMAP(REG_incps)
         outcps = REGISTER_MEMMAP(REG_outcps)
         resetcps = REGISTER_MEMMAP(REG_resetcps)
@@ -253,11 +249,10 @@ Public Class DPP
         SyncFromDevice()
         Dim RES As UInt32
         RES = REGISTER_MEMMAP(REG_available_trigger_arm_trigger_pos)
-        ' REG_outcps (12) and REG_resetcps (11) serve only as shift counts here. Bit 12 flags that
-        ' data is ready, bit 11 flags that the trigger is armed, and the low 11 bits give the
-        ' trigger position (0 to 2047).
-        OUT_FIFO_READ_COUNT = (RES >> REG_outcps) And &H1
-        TRIGGER_ARMED = (RES >> REG_resetcps) And &H1
+        ' Bit 12 flags that data is ready, bit 11 flags that the trigger is armed, and the low 11
+        ' bits give the trigger position (0 to 2047).
+        OUT_FIFO_READ_COUNT = (RES >> 12) And &H1
+        TRIGGER_ARMED = (RES >> 11) And &H1
         TRIGGER_POS = RES And &H7FF
         If (OUT_FIFO_READ_COUNT = 1) Then
             Dim adcdd(2048) As UInteger
@@ -274,10 +269,9 @@ Public Class DPP
                 tmp = 2048 + tmp
             End If
             For jj = tmp To 2047
-                ' REG_TRIG_delay_DATA (28) is used as a shift count; bit 28 of each word is the
-                ' energy trigger flag. energytrigger is not resized here, so the caller must pass
-                ' an array long enough for the samples written.
-                If (((adcdd(jj) >> REG_TRIG_delay_DATA) And &H1) <> 0) Then
+                ' Bit 28 of each word is the energy trigger flag. energytrigger is not resized here,
+                ' so the caller must pass an array long enough for the samples written.
+                If (((adcdd(jj) >> 28) And &H1) <> 0) Then
                     energytrigger(cnt1) = 1
                 Else
                     energytrigger(cnt1) = 0
@@ -285,27 +279,27 @@ Public Class DPP
                 ' Each word packs two 14-bit samples: channel A in bits 14 to 27 and channel B in
                 ' bits 0 to 13. When u1 or u2 is set, values above &H2000 (8192) have &H4000
                 ' (16384) subtracted, so 16000 becomes -384 and 8192 stays positive.
-                data1(cnt1) = Val((adcdd(jj) >> 14) And &H3FFF)
+                data1(cnt1) = (adcdd(jj) >> 14) And &H3FFF
                 If (data1(cnt1) > &H2000) And u1 Then
                     data1(cnt1) = data1(cnt1) - &H4000
                 End If
-                data2(cnt1) = Val(adcdd(jj) And &H3FFF)
+                data2(cnt1) = adcdd(jj) And &H3FFF
                 If (data2(cnt1) > &H2000) And u2 Then
                     data2(cnt1) = data2(cnt1) - &H4000
                 End If
                 cnt1 += 1
             Next
             For jj = 0 To tmp - 1
-                If (((adcdd(jj) >> REG_TRIG_delay_DATA) And &H1) <> 0) Then
+                If (((adcdd(jj) >> 28) And &H1) <> 0) Then
                     energytrigger(cnt1) = 1
                 Else
                     energytrigger(cnt1) = 0
                 End If
-                data1(cnt1) = Val((adcdd(jj) >> 14) And &H3FFF)
+                data1(cnt1) = (adcdd(jj) >> 14) And &H3FFF
                 If (data1(cnt1) > &H2000) And u1 Then
                     data1(cnt1) = data1(cnt1) - &H4000
                 End If
-                data2(cnt1) = Val(adcdd(jj) And &H3FFF)
+                data2(cnt1) = adcdd(jj) And &H3FFF
                 If (data2(cnt1) > &H2000) And u2 Then
                     data2(cnt1) = data2(cnt1) - &H4000
                 End If
@@ -322,7 +316,7 @@ Public Class DPP
         Return -1
     End Function
     Public Function DPP_ANALOG_setGain(g1 As Integer, g2 As Integer, offset As Integer)
-        Dim REG As Object, RES1, RES2 As Object
+        Dim REG, RES1, RES2 As String
         If (g1 = 0) Then RES2 = "0111"
         If (g1 = 1) Then RES2 = "1011"
         If (g1 = 2) Then RES2 = "1101"
@@ -345,8 +339,6 @@ Public Class DPP
     Public Function DPP_ANALOG_setInput2(R50 As Integer, div2 As Integer)
         _R50 = R50
         _indiv2 = div2
-        Dim RES As UInt32
-        RES = R50 + div2 * &H2
         DPP_ANALOG_InputSET(R50, div2)
         UpdateCommonRegister()
     End Function
@@ -425,16 +417,15 @@ Public Class DPP
         Dim nn As UInt32
         If offset < 0 Then nn = 2 ^ 16 - 1 + offset Else nn = offset
 
-        ' REG_DECONV_C1 (16) is used as a shift count, placing the offset in the upper 16 bits. A
-        ' negative offset is stored as 65535+offset, so -1 becomes 65534. DPP_GetDECONV_OFFSET
-        ' decodes it back to -1.
-        REGISTER_MEMMAP(REG_DECONV_zerooffset_reg) = nn << REG_DECONV_C1
+        ' The offset sits in the upper 16 bits. A negative offset is stored as 65535+offset, so -1
+        ' becomes 65534. DPP_GetDECONV_OFFSET decodes it back to -1.
+        REGISTER_MEMMAP(REG_DECONV_zerooffset_reg) = nn << 16
     End Function
     Public Function DPP_GetDECONV_OFFSET(ByRef offset As Integer)
         Dim nn As UInt32
         Dim RES As Integer
         nn = REGISTER_MEMMAP(REG_DECONV_zerooffset_reg)
-        RES = nn >> REG_DECONV_C1
+        RES = nn >> 16
         If (RES > &H7FFF) Then RES = -(2 ^ 16 - 1 - RES)
         offset = RES
 
@@ -442,10 +433,10 @@ Public Class DPP
     Public Function DPP_SAT_EnableVALSET(ByVal enable As Integer, vall As Integer)
         ' The enable flag sits at bit 16 and the value in the low 16 bits; the getter masks the
         ' same fields.
-        REGISTER_MEMMAP(REG_SATEnableVal) = (enable << REG_DECONV_C1) + vall
+        REGISTER_MEMMAP(REG_SATEnableVal) = (enable << 16) + vall
     End Function
     Public Function DPP_SAT_EnableVALGET(ByRef enable As Integer, ByRef vall As Integer)
-        enable = (REGISTER_MEMMAP(REG_SATEnableVal) >> REG_DECONV_C1) And &H1
+        enable = (REGISTER_MEMMAP(REG_SATEnableVal) >> 16) And &H1
         vall = (REGISTER_MEMMAP(REG_SATEnableVal) And &HFFFF)
     End Function
     Public Function DPP_TRIGGER_SetTrshd(ByVal val As Integer)
@@ -547,12 +538,11 @@ Public Class DPP
         ' This clears the flag only in the local copy; it reaches the device at the next
         ' SyncToDevice.
         REGISTER_MEMMAP(REG_SPE_flush) = 0
-        ' REG_ADDRESS_DATAREG (&H2000 = 8192) is used as the word count and equals READCOUNT. Each
-        ' word holds two 16-bit bins, low half first, giving 16384 bins.
-        HAL.ReadFromFPGA(read_buf, SPECTRUM_ADDRESS, (REG_ADDRESS_DATAREG))
+        ' Each word holds two 16-bit bins, low half first, giving 16384 bins.
+        HAL.ReadFromFPGA(read_buf, SPECTRUM_ADDRESS, READCOUNT)
         tmp = 0
         For jj = 0 To READCOUNT - 1
-            data(cnt1) = (read_buf(jj) >> 0 And &HFFFF)
+            data(cnt1) = (read_buf(jj) And &HFFFF)
             If data(cnt1) > tmp Then tmp = data(cnt1)
             data(cnt1 + 1) = (read_buf(jj) >> 16 And &HFFFF)
             If data(cnt1 + 1) > tmp Then tmp = data(cnt1 + 1)
@@ -665,8 +655,7 @@ Public Class DPP
         SyncToDevice()
 
         While (running <> 0)
-            ' 983040 equals DIGITIZER_ADDRESS (&HF0000).
-            HAL.ReadFromFPGA(ADC1, 983040, READCOUNT)
+            HAL.ReadFromFPGA(ADC1, DIGITIZER_ADDRESS, READCOUNT)
             For jj = 0 To READCOUNT - 1
                 ' An all-ones word ends an event. It counts only if samples arrived since the last
                 ' separator, so consecutive separators count once.
@@ -685,9 +674,9 @@ Public Class DPP
                     ' Only the first 2048 samples of an event are kept, at offset counter*2048.
                     ' Values above 8192 are always converted to negative.
                     If (zero < EVENTFULL) Then
-                        Data(counter * EVENTFULL + zero) = Int(ADC1(jj) And &H3FFF)
+                        Data(counter * EVENTFULL + zero) = ADC1(jj) And &H3FFF
                         If Data(counter * EVENTFULL + zero) > &H2000 Then Data(counter * EVENTFULL + zero) = Data(counter * EVENTFULL + zero) - &H4000
-                        Data(counter * EVENTFULL + zero + 1) = Int((ADC1(jj) >> 14) And &H3FFF)
+                        Data(counter * EVENTFULL + zero + 1) = (ADC1(jj) >> 14) And &H3FFF
                         If Data(counter * EVENTFULL + zero + 1) > &H2000 Then Data(counter * EVENTFULL + zero + 1) = Data(counter * EVENTFULL + zero + 1) - &H4000
                     End If
                     zero += 2
