@@ -7,8 +7,6 @@ Imports System.Text
 
 Public Class Sock_PMP
 
-
-    Private LastConfig As Device_data
 #Region "Costanti e variabili di bootloader"
     Public Const GET_VERSION As Byte = &H1
     Public Const ERASE_FLASH As Byte = &H2
@@ -62,9 +60,9 @@ Public Class Sock_PMP
     Private STATUS_socket As Socket
     Private STATUS_endpoint As IPEndPoint
     Private STATUS_connesso As Boolean
-    Private UDP_standard_timeout = 1000
-    Private UDP_FWUP_timeout = 250
-    Private UDP_FWUP_retries = 20
+    Private UDP_standard_timeout As Integer = 1000
+    Private UDP_FWUP_timeout As Integer = 250
+    Private UDP_FWUP_retries As Integer = 20
     Private crc_table() As UShort = {0, &H1021, &H2042, &H3063, &H4084, &H50A5, &H60C6, &H70E7, _
         &H8108, &H9129, &HA14A, &HB16B, &HC18C, &HD1AD, &HE1CE, &HF1EF}
 #End Region
@@ -149,8 +147,7 @@ Public Class Sock_PMP
 
             pos_at_d_buf = 0
             start_date = Date.Now
-            pos_at_d_buf = 0
-            Totalbytes = 4 * (((System.Math.Round(Val(commbuf(9)))) << 16) + ((System.Math.Round(Val(commbuf(10)))) << 8) + Val(commbuf(11) + 1))
+            Totalbytes = 4 * (commbuf(9) * 65536 + commbuf(10) * 256 + commbuf(11) + 1)
             stream.Write(commbuf, 0, 12)
             buf_length = 12
             If Totalbytes > 65536 Then 'per trasferimenti superiori a 64k per volta
@@ -264,8 +261,6 @@ Public Class Sock_PMP
             COMM_client_esistente = True
 
             If client.Connected Then
-                Dim d(0 To 1) As UInt32
-
                 COMM_OpenConnection = True
                 COMM_connesso = True
             Else
@@ -323,18 +318,14 @@ Public Class Sock_PMP
         Dim max_buffer_length As Integer
         Dim buffer_length_1 As Integer
         Dim buffer_length_2 As Integer
-        Dim bufferlength As Integer
         Dim i As Integer
         Dim [rem] As UInt64
         Dim temp_length As Integer
         Dim start_date As DateTime
         Dim end_date As DateTime
         Dim elapsed_time As TimeSpan
-        Dim tempo As Integer
         Dim Totalbytes As Double
         Dim still_to_read, to_read, haveread, just_read As UInt32
-
-        Dim thispass_writted, buf_length, thispass_readed As Integer
 
 
         ReDim commbuf(0 To 200)
@@ -367,19 +358,12 @@ TENTA_AGAIN:
             temp_length = temp_length - (commbuf(10) * 256)
             commbuf(11) = temp_length
 
-            thispass_readed = 0
             current_position = 0
 
             start_date = Date.Now
 
-
-            tempo = 0
-            tempo = tempo + 1
-
-            thispass_readed = 0
             stream.Write(commbuf, 0, 12)
-            Dim buf_lenght As Integer = 12
-            Totalbytes = 4 * (((System.Math.Round(Val(commbuf(9)))) << 16) + ((System.Math.Round(Val(commbuf(10)))) << 8) + Val(commbuf(11) + 1))
+            Totalbytes = 4 * (commbuf(9) * 65536 + commbuf(10) * 256 + commbuf(11) + 1)
 
             If Totalbytes > 65536 * 32 Then
                 If commbuf(8) > 0 Then
@@ -540,12 +524,8 @@ TENTA_AGAIN:
         STATUS_socket.ReceiveTimeout = UDP_standard_timeout
 
         STATUS_connesso = True
-        Dim status As Boolean
-        Dim i As UShort
 
-        status = STATUS_Get_Version(fw_str, version)
-        i = 0
-        Return status
+        Return STATUS_Get_Version(fw_str, version)
 
 
     End Function
@@ -672,7 +652,6 @@ TENTA_AGAIN:
         Dim i, j, k, tot_bytes As UShort
         Dim tries As Integer
         Dim success As Boolean
-        Dim line As UInt32
         Dim rx_len As UInt16
         Dim SR As New System.IO.StreamReader(filename)
 
@@ -739,7 +718,6 @@ TENTA_AGAIN:
 
         End While
         SR.Close()
-        line = 0
 
         STATUS_socket.ReceiveTimeout = UDP_standard_timeout
 
@@ -783,7 +761,7 @@ TENTA_AGAIN:
             len -= 1
             tmp = (crc_result >> 12) Xor (data(i) >> 4)
             crc_result = crc_table(tmp And &HF) Xor (crc_result << 4)
-            tmp = (crc_result >> 12) Xor (data(i) >> 0)
+            tmp = (crc_result >> 12) Xor data(i)
             crc_result = crc_table(tmp And &HF) Xor (crc_result << 4)
             i += 1
         End While
@@ -792,7 +770,6 @@ TENTA_AGAIN:
 
     Public Function STATUS_Reboot_Board() As Boolean
 
-        Dim command As Byte
         Dim payload() As Byte
         Dim tmp_buf(0 To 30) As Byte
         Dim tx_len As Byte
@@ -856,8 +833,6 @@ TENTA_AGAIN:
     Public Function STATUS_Write_Conf()
         Dim tmp_buf(0 To 30) As Byte
         Dim command As Byte
-        Dim fw_string As String
-        Dim version As String
         Dim tx_len As Byte
         Dim paylen As UInt16
         Dim rx_len As Byte
@@ -1013,11 +988,7 @@ TENTA_AGAIN:
 
 
 
-                    If STATUS_Parse_RX_buf(rx_buf, rx_len, command, tx_buf, paylen) Then
-
-                        tx_len = tx_len
-
-                    Else
+                    If Not STATUS_Parse_RX_buf(rx_buf, rx_len, command, tx_buf, paylen) Then
                         written = False
                     End If
                 Catch ex As Exception
@@ -1043,7 +1014,7 @@ TENTA_AGAIN:
         Dim tmp_config(0 To 512) As Byte
         Dim tmp_buf(0 To 30) As Byte
         Dim var_uint As UInteger
-        Dim tx_len, k, j As UInteger
+        Dim tx_len, j As UInteger
         Dim paylen As UInt16
         Dim rx_len As Byte
 
@@ -1070,8 +1041,6 @@ TENTA_AGAIN:
                     End If
 
                 Next
-
-                tx_len = tx_len
 
                 Board_IP_Address = (config_info(0) << 24) + (config_info(1) << 16) + (config_info(2) << 8) + (config_info(3))
                 Board_NetMask = (config_info(4) * 256 * 256 * 256) + (config_info(5) * 256 * 256) + (config_info(6) * 256) + config_info(7)
@@ -1295,8 +1264,6 @@ TENTA_AGAIN:
     Public Function Scan_NI_products() As NI_devices
         Dim NI_list As NI_devices
         Dim network_interfaces() As NetworkInformation.NetworkInterface
-        Dim local_adapter As String
-        Dim local_address As String
         Dim current_interface As NetworkInformation.NetworkInterface
         Dim local_endpoint As Net.IPEndPoint
         Dim ipproperties As NetworkInformation.IPInterfaceProperties
@@ -1307,7 +1274,7 @@ TENTA_AGAIN:
         Dim UDPclient As Sockets.UdpClient
         Dim return_bytes() As Byte
         Dim brdcast As Boolean
-        Dim i, j As UShort
+        Dim i As UShort
 
         NI_list.initialize()
         'get the addresses of the network interfaces
@@ -1404,7 +1371,7 @@ TENTA_AGAIN:
         ReDim Preserve send_bytes(0 To send_bytes.Length + 8)
 
         For i = 0 To 7
-            send_bytes(33 + i) = serial_number(0 + i)
+            send_bytes(33 + i) = serial_number(i)
         Next
 
         UDPclient.Send(send_bytes, send_bytes.Length, local_endpoint)
@@ -1424,7 +1391,6 @@ TENTA_AGAIN:
 
     Public Function STATUS_Start_App() As Boolean
 
-        Dim command As Byte
         Dim payload() As Byte
         Dim tmp_buf(0 To 30) As Byte
         Dim tx_len As Byte
@@ -1452,7 +1418,6 @@ TENTA_AGAIN:
         Dim tmp_buf(0 To 30) As Byte
         Dim rx_buf(0 To 32) As Byte
         Dim payload(0 To 512) As Byte
-        Dim tx_buf(0 To 4096) As Byte
         Dim tx_len As Byte
         Dim rx_len As Byte
 
@@ -1512,14 +1477,9 @@ TENTA_AGAIN:
     End Function
 
     Public Function STATUS_Strobe_FPGA_Power_Supply()
-        Dim command As Byte
-        Dim paylen As UInt16
         Dim tmp_buf(0 To 30) As Byte
-        Dim rx_buf(0 To 32) As Byte
         Dim payload(0 To 512) As Byte
-        Dim tx_buf(0 To 4096) As Byte
         Dim tx_len As Byte
-        Dim rx_len As UInt16
 
         If STATUS_connesso Then
             tmp_buf = STATUS_Create_TX_buf(STROBE_POWER_SUPPLY, payload, 0, tx_len)
@@ -1528,15 +1488,7 @@ TENTA_AGAIN:
 
 
             If STATUS_send_frame(tmp_buf) Then
-
-                Try
-
-                    Return True
-
-                Catch ex As Exception
-                    Return False
-                End Try
-
+                Return True
             Else
                 Return False
             End If
