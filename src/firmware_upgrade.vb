@@ -10,8 +10,7 @@ Public Class firmware_upgrade
     Dim BITSTREAM() As UInteger
     Dim BITSTREAM_length As Integer
     Dim ConnectionMode As Integer
-    Dim currentDebugStep As Integer = 0
-    Dim temmpath As String
+    Dim temppath As String
     Dim fileextracted As Boolean = False
     Dim FPGAvalid As Boolean = False
     Dim FPGAfile As String
@@ -125,15 +124,15 @@ Public Class firmware_upgrade
 
 
     End Sub
-    Private Sub Button6_Click(sender As Object, e As EventArgs) Handles startButton.Click
+    Private Sub startButton_Click(sender As Object, e As EventArgs) Handles startButton.Click
         DebugAutoMsg(0)
         indicator.Text = "Starting upgrade process..."
         Application.DoEvents()
         startButton.Enabled = False
 
-        If IO.File.Exists(temmpath + "\" + FPGAfile) Then
+        If IO.File.Exists(temppath + "\" + FPGAfile) Then
             DebugAutoMsg(1)
-            Dim FPGAname As String = IO.Path.GetExtension(temmpath + "\" + FPGAfile).ToLower()
+            Dim FPGAname As String = IO.Path.GetExtension(temppath + "\" + FPGAfile).ToLower()
             If (FPGAname = ".flash") Then
                 If (MsgBox("You are attemptin to reprogram the whole flash. This is an high risk operation. If it fail, you will not have any chance to reprogram the board. Are you sure?", vbCritical Or MsgBoxStyle.YesNo, "Bootloader reprogramming") <> MsgBoxResult.Yes) Then
                     startButton.Enabled = True
@@ -153,7 +152,7 @@ Public Class firmware_upgrade
                     End If
                 Loop Until BLenablers = 1
                 Threading.Thread.Sleep(1000)
-                PROGRAMBITSTREAM(temmpath + "\" + FPGAfile, 0, "bb")
+                PROGRAMBITSTREAM(temppath + "\" + FPGAfile, 0, "bb")
             ElseIf (FPGAname = ".boot") Then
                 If (MsgBox("You are attempting to reprogram the bootloader. This is an high risk operation. If it fail, you will not have any chance to reprogram the board. Are you sure?", vbCritical Or MsgBoxStyle.YesNo, "Bootloader reprogramming") <> MsgBoxResult.Yes) Then
                     startButton.Enabled = True
@@ -174,7 +173,7 @@ Public Class firmware_upgrade
                     End If
                 Loop Until BLenablers = 1
                 Threading.Thread.Sleep(1000)
-                PROGRAMBITSTREAM(temmpath + "\" + FPGAfile, &H10000, "bb")
+                PROGRAMBITSTREAM(temppath + "\" + FPGAfile, &H10000, "bb")
             Else
                 indicator.Text = "FPGA is rebooting in bootloader mode"
                 DebugAutoMsg(2)
@@ -194,7 +193,7 @@ Public Class firmware_upgrade
                 DebugAutoMsg(4)
                 Threading.Thread.Sleep(1000)
                 Application.DoEvents()
-                PROGRAMBITSTREAM(temmpath + "\" + FPGAfile, &H400000, "14")
+                PROGRAMBITSTREAM(temppath + "\" + FPGAfile, &H400000, "14")
                 DebugAutoMsg(5)
                 indicator.Text = "FPGA is rebooting in standard mode"
                 Application.DoEvents()
@@ -217,7 +216,7 @@ Public Class firmware_upgrade
 
             End If
         End If
-        If IO.File.Exists(temmpath + "\" + uCfile) Then
+        If IO.File.Exists(temppath + "\" + uCfile) Then
             DPPe.CloseConnection()
             MsgBox("Switch off the DT5770 pressing the power button shortly.", vbExclamation)
 
@@ -285,8 +284,8 @@ Public Class firmware_upgrade
                 Dim strdata As String
                 Dim bufflength As UShort
                 Dim totalline As Integer
-                totalline = IO.File.ReadAllLines(temmpath + "\" + uCfile).Length
-                Dim sr As New IO.StreamReader(temmpath + "\" + uCfile)
+                totalline = IO.File.ReadAllLines(temppath + "\" + uCfile).Length
+                Dim sr As New IO.StreamReader(temppath + "\" + uCfile)
                 Dim linenum As Integer = 0
                 Dim firstwrite As Integer = 1
                 Dim fullline As String
@@ -376,10 +375,10 @@ Public Class firmware_upgrade
                 Application.DoEvents()
                 DPPe.DPP_pic_Start_FW_Upload()
                 DPPe.DPP_pic_Erase_Flash()
-                Dim totalline As Integer = IO.File.ReadAllLines(temmpath + "\" + uCfile).Length
+                Dim totalline As Integer = IO.File.ReadAllLines(temppath + "\" + uCfile).Length
                 Dim strdata As String
                 Dim lastdata As String = ""
-                Dim sr As New IO.StreamReader(temmpath + "\" + uCfile)
+                Dim sr As New IO.StreamReader(temppath + "\" + uCfile)
                 Dim rowcounter As Integer = 0
 
                 Do Until sr.EndOfStream
@@ -444,11 +443,9 @@ Public Class firmware_upgrade
         startButton.Enabled = True
     End Sub
     Private Function WaitFree(ByVal FLASHCONTROLLERBA As UInt32)
-        Dim target As New DateTime
-        target = DateTime.Now
+        Dim target As DateTime = DateTime.Now
 anotherwait:
-        Dim delta As New TimeSpan
-        delta = DateTime.Now - target
+        Dim delta As TimeSpan = DateTime.Now - target
         If delta.Seconds > 10 Then
             Return -1
         End If
@@ -491,8 +488,6 @@ anotherwait:
             tr.CopyTo(ms)
             Using br As BinaryReader = New BinaryReader(ms)
 
-                Dim c As Integer = 0
-                Dim len As Integer = br.BaseStream.Length
                 Dim i As Double
 
                 ReDim BITSTREAM(br.BaseStream.Length)
@@ -528,7 +523,6 @@ anotherwait:
         Dim errors As Integer = 0
         Dim index As Integer = 0
         Dim numberofpage As Double
-        Dim retry As Integer = 0
 
         DPPe.DirectRegWrite(&HABBA5511UI, &HFFF02005UI)
 
@@ -637,7 +631,7 @@ terminate:
         'setting reboot address
         DPPe.DirectRegWrite(&HABBA5511UI, &HFFF02005UI) ' enable reboot
         DPPe.DirectRegWrite(FLASHADDRESS, &HFFF02004UI) ' reboot address
-        DPPe.DirectRegWrite((1), &HFFF02003UI)
+        DPPe.DirectRegWrite(1, &HFFF02003UI)
         Threading.Thread.Sleep(5000)
         DPPe.DirectRegWrite(0, &HFFFFFFFEUI)
 
@@ -697,26 +691,26 @@ terminate:
             fileextracted = False
             FPGAvalid = False
             uCvalid = False
-            temmpath = IO.Path.GetTempPath + OpenFileDialog1.SafeFileName
+            temppath = IO.Path.GetTempPath + OpenFileDialog1.SafeFileName
             Try
-                IO.Directory.Delete(temmpath, True)
+                IO.Directory.Delete(temppath, True)
 
             Catch ex As Exception
 
             End Try
             'check if directory does not exists; if not, make it
-            If Not IO.Directory.Exists(temmpath) Then
+            If Not IO.Directory.Exists(temppath) Then
                 Try
-                    IO.Directory.CreateDirectory(temmpath)
+                    IO.Directory.CreateDirectory(temppath)
                 Catch ex As Exception
-                    MsgBox("I'm unable to extract file in your system TEMP folder " & temmpath, MsgBoxStyle.Critical)
+                    MsgBox("I'm unable to extract file in your system TEMP folder " & temppath, MsgBoxStyle.Critical)
                     Exit Sub
                 End Try
             End If
             Try
-                System.IO.Compression.ZipFile.ExtractToDirectory(OpenFileDialog1.FileName, temmpath)
+                System.IO.Compression.ZipFile.ExtractToDirectory(OpenFileDialog1.FileName, temppath)
             Catch ex As Exception
-                MsgBox("I'm unable to extract file in your system TEMP folder " & temmpath, MsgBoxStyle.Critical)
+                MsgBox("I'm unable to extract file in your system TEMP folder " & temppath, MsgBoxStyle.Critical)
                 Exit Sub
 
             End Try
@@ -724,12 +718,8 @@ terminate:
             Dim xDocument As System.Xml.XmlDocument = New System.Xml.XmlDocument()
             xDocument.XmlResolver = Nothing
 
-            Dim xnList As Xml.XmlNodeList
             Try
-                xDocument.Load(temmpath + "\content.xml")
-                xnList = xDocument.SelectNodes("/DT5770")
-
-
+                xDocument.Load(temppath + "\content.xml")
             Catch ex As Exception
                 MsgBox("The selected file is not compatible with DT5770 device", MsgBoxStyle.Critical)
                 Exit Sub
@@ -737,7 +727,7 @@ terminate:
             Try
                 FPGAfileversion = xDocument.SelectSingleNode("/DT5770/FPGA/version").InnerText
                 FPGAfile = xDocument.SelectSingleNode("/DT5770/FPGA/filename").InnerText
-                If IO.File.Exists(temmpath + "\" + FPGAfile) Then
+                If IO.File.Exists(temppath + "\" + FPGAfile) Then
                     FPGAvalid = True
                 Else
                     FPGAvalid = False
@@ -748,7 +738,7 @@ terminate:
             Try
                 uCfileversion = xDocument.SelectSingleNode("/DT5770/uC/version").InnerText
                 uCfile = xDocument.SelectSingleNode("/DT5770/uC/filename").InnerText
-                If IO.File.Exists(temmpath + "\" + uCfile) Then
+                If IO.File.Exists(temppath + "\" + uCfile) Then
                     uCvalid = True
                 Else
                     uCvalid = False
@@ -774,15 +764,11 @@ terminate:
 
     End Sub
 
-    Private Sub btn_Change_User_Settings_Click(sender As Object, e As EventArgs)
-
-    End Sub
-
     Private Sub mUSB_CheckedChanged(sender As Object, e As EventArgs) Handles mUSB.CheckedChanged
         wChIp.Visible = mUSB.Checked
     End Sub
 
-    Private Sub btn_Change_User_Settings_Click_1(sender As Object, e As EventArgs) Handles btn_Change_User_Settings.Click
+    Private Sub btn_Change_User_Settings_Click(sender As Object, e As EventArgs) Handles btn_Change_User_Settings.Click
         If MsgBox("You are changing the ethernet configuration of the DT5770" & _
            Chr(13) & Chr(10) & Chr(13) & Chr(10) & "The new ip will be:" & Val(txtUIP1.Text) & "." & Val(txtUIP2.Text) & "." & Val(txtUIP3.Text) & "." & Val(txtUIP4.Text) & _
            Chr(13) & Chr(10) & "Press YES to store the new configuration" _
