@@ -180,7 +180,7 @@ Public Class Sock_PMP
                     Next
                 End If
 
-                buffer_length_1 = (commbuf(11) + 1 + commbuf(10) * 256 + commbuf(9) * 256 * 256) * 4
+                buffer_length_1 = Totalbytes
                 max_buffer_length = 65536 'pow(2,16)
                 buffer_length_2 = buffer_length_1 \ max_buffer_length
                 buffer_length_1 = buffer_length_1 - buffer_length_2 * max_buffer_length
@@ -419,7 +419,7 @@ TENTA_AGAIN:
                     Next
                 End If
 
-                buffer_length_1 = (commbuf(11) + 1 + commbuf(10) * 256 + commbuf(9) * 256 * 256) * 4
+                buffer_length_1 = Totalbytes
                 max_buffer_length = 65536 * 32
                 buffer_length_2 = buffer_length_1 \ max_buffer_length
                 buffer_length_1 = buffer_length_1 - buffer_length_2 * max_buffer_length
