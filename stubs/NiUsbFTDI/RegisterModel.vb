@@ -12,34 +12,64 @@ Namespace NiUsbFTDI
         Private Const BRIDGE_COMMAND As UInt32 = &HFFFD0000UI
         Private Const BRIDGE_DATA As UInt32 = &HFFFD8000UI
 
-        Private ReadOnly Regs As New Dictionary(Of UInt32, UInt32) From {
+        Private Shared ReadOnly PowerOn As New Dictionary(Of UInt32, UInt32) From {
             {&HA0004UI, &HAB90FC02UI}, {&HD0009UI, FpgaVersion},
             {&HFFF020FFUI, &HABBA1983UI}, {&HFFF02000UI, 1UI}, {&HFFFD0004UI, &H600DUI}}
+        ''' <summary>The words in pages of 64K by the high 16 bits of their address, so that a block is a few array copies.</summary>
+        Private ReadOnly Pages As New Dictionary(Of UInt32, UInt32())
         ''' <summary>Data bytes of valid HEX records that reached the uC bootloader.</summary>
         Public HexDataBytes As Integer
 
+        Public Sub New()
+            For Each pair In PowerOn
+                Write(pair.Key, pair.Value)
+            Next
+        End Sub
+
+        Private Function Page(ByVal address As UInt32) As UInt32()
+            Dim words As UInt32() = Nothing
+            If Not Pages.TryGetValue(address >> 16, words) Then
+                words = New UInt32(&HFFFF) {}
+                Pages(address >> 16) = words
+            End If
+            Return words
+        End Function
+
+        ''' <summary>Copies a block into the pages (store) or out of them, one page at a time.</summary>
+        Private Sub Copy(ByVal address As UInt32, ByVal data() As UInt32, ByVal length As Integer, ByVal store As Boolean)
+            Dim i As Integer = 0
+            While i < length
+                Dim a As UInt32 = CUInt(address + i)
+                Dim n As Integer = Math.Min(length - i, &H10000 - (a And &HFFFF))
+                If store Then Array.Copy(data, i, Page(a), a And &HFFFF, n) Else Array.Copy(Page(a), a And &HFFFF, data, i, n)
+                i += n
+            End While
+        End Sub
+
         Public Function Read(ByVal address As UInt32) As UInt32
-            SyncLock Regs
-                Dim value As UInt32 = 0
-                Regs.TryGetValue(address, value)
-                Return value
+            SyncLock Pages
+                Return Page(address)(address And &HFFFF)
             End SyncLock
         End Function
         Public Sub Read(ByVal address As UInt32, ByVal data() As UInt32, ByVal length As Integer)
-            For i = 0 To length - 1
-                data(i) = Read(CUInt(address + i))
-            Next
+            SyncLock Pages
+                Copy(address, data, length, False)
+            End SyncLock
         End Sub
+        ''' <summary>Stores the block, then applies the rules of the registers that it holds.</summary>
         Public Sub Write(ByVal address As UInt32, ByVal data() As UInt32, ByVal length As Integer)
-            For i = 0 To length - 1
-                Write(CUInt(address + i), data(i))
-            Next
+            SyncLock Pages
+                Copy(address, data, length, True)
+                For Each trigger In {WRITESTROBE, &HFFF02003UI, BRIDGE_COMMAND}
+                    If trigger >= address AndAlso trigger - address < length Then Write(trigger, data(trigger - address))
+                Next
+            End SyncLock
         End Sub
         Public Sub Write(ByVal address As UInt32, ByVal value As UInt32)
-            SyncLock Regs
-                Regs(address) = value
-                If address = WRITESTROBE AndAlso Read(REBOOT_SLOT) = &HABCD1111UI Then Regs(BOOT_STATUS) = &H5A010000UI
-                If address = &HFFF02003UI AndAlso value = 1 Then Regs(BOOT_STATUS) = 0
+            SyncLock Pages
+                Page(address)(address And &HFFFF) = value
+                If address = WRITESTROBE AndAlso Read(REBOOT_SLOT) = &HABCD1111UI Then Write(BOOT_STATUS, &H5A010000UI)
+                If address = &HFFF02003UI AndAlso value = 1 Then Write(BOOT_STATUS, 0)
                 If address = BRIDGE_COMMAND Then
                     If value = 1 OrElse value = 3 Then
                         Dim length As Integer = Read(&HFFFD0001UI)
@@ -49,7 +79,7 @@ Namespace NiUsbFTDI
                         Next
                         CountHexData(bytes)
                     End If
-                    Regs(&HFFFD0002UI) = 1
+                    Write(&HFFFD0002UI, 1)
                 End If
             End SyncLock
         End Sub
